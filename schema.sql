@@ -1,0 +1,12 @@
+CREATE TABLE IF NOT EXISTS reasontextgroup (
+  ReasonGroupID INT NOT NULL PRIMARY KEY,
+  ReasonGroupName VARCHAR(100) NOT NULL
+);
+
+CREATE TABLE IF NOT EXISTS reasontext (
+  ReasonId INT NOT NULL PRIMARY KEY,
+  ReasonGroupID INT NOT NULL,
+  ReasonText VARCHAR(255) NULL,
+  Ordering INT NOT NULL DEFAULT 1,
+  Deleted TINYINT NOT NULL DEFAULT 0
+);
