@@ -31,6 +31,13 @@ Public Class ReasonTextTests
         End Using
     End Function
 
+    Private Shared Function Connections() As Integer
+        Using cnn As New MySqlConnection(ConnectionString), cmd As New MySqlCommand("SELECT VARIABLE_VALUE FROM information_schema.GLOBAL_STATUS WHERE VARIABLE_NAME='CONNECTIONS'", cnn)
+            cnn.Open()
+            Return CInt(cmd.ExecuteScalar())
+        End Using
+    End Function
+
     Private Shared Function GetPage(ByVal url As String) As String
         Dim response = Client.GetAsync(url).Result
         Assert.Equal(HttpStatusCode.OK, response.StatusCode)
@@ -67,6 +74,13 @@ Public Class ReasonTextTests
         Dim order = {"<b>Void</b>", "&nbsp;Voided<", "<b>Refund</b>", "&nbsp;First<", "&nbsp;Second<"}.Select(Function(s) html.IndexOf(s)).ToArray()
         Assert.True(order(0) >= 0 AndAlso order.SequenceEqual(order.OrderBy(Function(i) i)), String.Join(",", order))
         Assert.DoesNotContain("Gone", html)
+
+        ' The page hands its connection back to the pool, so more requests open no new ones.
+        Dim before = Connections()
+        For i = 1 To 20
+            GetPage(Page)
+        Next
+        Assert.InRange(Connections() - before, 0, 2)
     End Sub
 
     <Fact>
@@ -101,6 +115,8 @@ Public Class ReasonTextTests
 
         AssertRedirectedToList(PostBack(url, "btnCancel", "1", "Other", "9"))
         Assert.Equal("2|After|6|0", Row(3))
+
+        AssertRedirectedToList(Client.GetAsync(Page & "?action=1&id=99").Result)
     End Sub
 
     <Fact>

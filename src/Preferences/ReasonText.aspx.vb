@@ -21,7 +21,7 @@ Public Class ReasonText
         If Not Page.IsPostBack Then
 
             ' An id of 0 or less drops the id filter, so the first listed reason loads; an unknown
-            ' or deleted id yields no row.
+            ' or deleted id yields no row and goes back to the list.
             If Request.QueryString("action") = 1 Then
                 btnUpdate.Visible = True
                 btnCancel.Visible = True
@@ -29,6 +29,7 @@ Public Class ReasonText
 
                 Dim dt As New DataTable
                 dt = GetReasonData(CInt(Request.QueryString("id")))
+                If dt.Rows.Count = 0 Then Response.Redirect("ReasonText.aspx")
                 If Not IsDBNull(dt.Rows(0).Item("ReasonText")) Then
                     txtReasonText.Text = dt.Rows(0).Item("ReasonText")
                 End If
@@ -52,6 +53,10 @@ Public Class ReasonText
             ShowGroup()
             ShowData()
         End If
+    End Sub
+
+    Protected Sub Page_Unload(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Unload
+        objCnn.Close()
     End Sub
 
     Protected Sub btnSave_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnSave.Click
