@@ -61,7 +61,7 @@ Public Class ReasonText
 
     Protected Sub btnSave_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnSave.Click
         Dim sSQL As String
-        Dim txtData As New DataTable
+        Dim dtMaxId As New DataTable
         Dim maxId As Integer = 0
         sSQL = ""
         Dim ordering As Integer = 1
@@ -71,8 +71,8 @@ Public Class ReasonText
         End If
         ' Highest id plus one, or 1 on an empty table; deleted rows count, so ids 1 to 7 give 8
         ' even with 7 deleted.
-        txtData = objDB.List("select case when max(ReasonId) is null then 1 else  max(ReasonId)+1 end as maxid from reasontext", objCnn)
-        maxId = txtData.Rows(0).Item("maxid")
+        dtMaxId = objDB.List("select case when max(ReasonId) is null then 1 else  max(ReasonId)+1 end as maxid from reasontext", objCnn)
+        maxId = dtMaxId.Rows(0).Item("maxid")
 
         ' Non-numeric ordering falls back to 1; a decimal is rounded, so 3.7 becomes 4.
         If IsNumeric(txtOrdering.Text) Then
