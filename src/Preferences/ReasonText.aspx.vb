@@ -166,7 +166,7 @@ Public Class ReasonText
         Dim dtData As New DataTable
         Dim drs As DataRow()
 
-        Dim strSort As String
+        Dim strFilter As String
 
         dtGroup = GetReasonGroup()
         dtData = GetReasonData(-1)
@@ -174,11 +174,11 @@ Public Class ReasonText
         If dtGroup.Rows.Count > 0 Then
 
             For ig As Integer = 0 To dtGroup.Rows.Count - 1
-                strSort = "ReasonGroupID=" & dtGroup.Rows(ig).Item("ReasonGroupID")
+                strFilter = "ReasonGroupID=" & dtGroup.Rows(ig).Item("ReasonGroupID")
 
                 'Call the Select method of the DataTable object to return 
                 'an array of DataRow objects.
-                drs = dtData.Select(strSort)
+                drs = dtData.Select(strFilter)
                 If drs.GetUpperBound(0) >= 0 Then
                     sb.Append("<table style=""width:80%;"">")
                     sb.Append("<tr>")
