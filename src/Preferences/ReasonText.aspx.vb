@@ -27,8 +27,7 @@ Public Class ReasonText
                 btnCancel.Visible = True
                 btnSave.Visible = False
 
-                Dim dt As New DataTable
-                dt = GetReasonData(CInt(Request.QueryString("id")))
+                Dim dt As DataTable = GetReasonData(CInt(Request.QueryString("id")))
                 If dt.Rows.Count = 0 Then Response.Redirect("ReasonText.aspx")
                 If Not IsDBNull(dt.Rows(0).Item("ReasonText")) Then
                     txtReasonText.Text = dt.Rows(0).Item("ReasonText")
@@ -61,7 +60,7 @@ Public Class ReasonText
 
     Protected Sub btnSave_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnSave.Click
         Dim sSQL As String
-        Dim dtMaxId As New DataTable
+        Dim dtMaxId As DataTable
         Dim maxId As Integer = 0
         sSQL = ""
         Dim ordering As Integer = 1
@@ -133,8 +132,7 @@ Public Class ReasonText
     ''' </summary>
     Public Function GetReasonData(ByVal reasonId As Integer) As DataTable
 
-        Dim strSQL As String = ""
-        strSQL = "Select g.ReasonGroupID,g.ReasonGroupName,st.* From reasontextgroup g, reasontext st Where g.ReasonGroupID=st.ReasonGroupID And Deleted=0 "
+        Dim strSQL As String = "Select g.ReasonGroupID,g.ReasonGroupName,st.* From reasontextgroup g, reasontext st Where g.ReasonGroupID=st.ReasonGroupID And Deleted=0 "
         If reasonId > 0 Then
             strSQL = strSQL & " And st.ReasonId=" & reasonId
         End If
@@ -143,14 +141,11 @@ Public Class ReasonText
     End Function
 
     Public Function GetReasonGroup() As DataTable
-        Dim strSQL As String = ""
-        strSQL = "select * from reasontextgroup"
-        Return objDB.List(strSQL, objCnn)
+        Return objDB.List("select * from reasontextgroup", objCnn)
 
     End Function
     Public Sub ShowGroup()
-        Dim dt As New DataTable
-        dt = GetReasonGroup()
+        Dim dt As DataTable = GetReasonGroup()
         If dt.Rows.Count > 0 Then
             ddlReasonGroup.DataTextField = "ReasonGroupName"
             ddlReasonGroup.DataValueField = "ReasonGroupID"
@@ -162,8 +157,8 @@ Public Class ReasonText
     Public Sub ShowData()
         Dim sb As New StringBuilder
 
-        Dim dtGroup As New DataTable
-        Dim dtData As New DataTable
+        Dim dtGroup As DataTable
+        Dim dtData As DataTable
         Dim drs As DataRow()
 
         Dim strFilter As String
